@@ -1,0 +1,13 @@
+Imports Cylaza.Sysatro.CAS.Domain
+
+Namespace Cylaza.Sysatro.CAS.Core
+    Public Class SettingsBLL
+
+        Public Function GetHospitalSettings() As HospitalSettingsDto
+            Dim settings As New HospitalSettingsDto
+            settings.WebImagePath = DataAccess.GetDataTable("SELECT hs_webimagepath FROM hospitalsettings").Rows(0)(0).ToString()
+            Return settings
+        End Function
+
+    End Class
+End Namespace
