@@ -1,0 +1,1 @@
+This is a marker file. The page is precompiled into bin/App.dll.
