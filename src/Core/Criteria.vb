@@ -1,5 +1,5 @@
 Namespace Cylaza.Sysatro.CAS.Core
-    ''' <summary>Conditions of a retrieve: column name and the value it must equal.</summary>
+    ''' <summary>Conditions of a retrieve; the page passes them empty.</summary>
     Public Class Criteria
         Inherits Dictionary(Of String, Object)
     End Class

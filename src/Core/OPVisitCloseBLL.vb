@@ -77,7 +77,8 @@ Namespace Cylaza.Sysatro.CAS.Core
                 End Using
                 Return True
             Catch ex As Exception
-                Call New GenFunction().AddToLogFile("Method : SaveVisitCloseEntry , Exception: " & ex.Message, ex, "", "")
+                Dim _GenFun As New GenFunction
+                _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message, ex, "", "")
                 Return False
             End Try
         End Function
