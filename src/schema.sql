@@ -16,7 +16,7 @@ CREATE TABLE hospitalsettings (
 
 CREATE TABLE opparameter (
     mh_code            varchar(10) PRIMARY KEY REFERENCES hospital,
-    opn_visitclosedays integer NOT NULL DEFAULT 0
+    opn_visitclosedays integer DEFAULT 0
 );
 
 CREATE TABLE users (

@@ -64,7 +64,7 @@ Public Class OP_VisitClosing
             Dim visitclosingdays As Integer
             visitclosingdays = 0
             If DT.Rows.Count > 0 Then
-                visitclosingdays = IIf(IsDBNull(DT.Rows(0)("OPN_VISITCLOSEDAYS").ToString()), "", DT.Rows(0)("OPN_VISITCLOSEDAYS").ToString())
+                visitclosingdays = IIf(DT.Rows(0)("OPN_VISITCLOSEDAYS").ToString() = "", 0, DT.Rows(0)("OPN_VISITCLOSEDAYS").ToString())
             End If
             hidvisitclosedays.Value = visitclosingdays
             hidvisitclose.Value = Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
@@ -103,7 +103,10 @@ Public Class OP_VisitClosing
     Protected Sub BtnShow_Click(sender As Object, e As EventArgs) Handles BtnShow.Click
         If txtFrom.Text.Trim.Length > 0 Then
             If Not _GenFun.ConvertToDate(txtFrom.Text.Trim, _FDate, "dd/MM/yyyy") Then
-                Throw New Exception("Error in From Date Format !")
+                _GenFun.RunScript(Me, "ShowError('Warning','Error in From Date Format !')", False)
+                txtFrom.Focus()
+                RunScript("dateload();")
+                Exit Sub
             End If
         Else
             _GenFun.RunScript(Me, "ShowError('Warning','Must enter from date ')", False)
@@ -113,7 +116,10 @@ Public Class OP_VisitClosing
         End If
         If txtTo.Text.Trim.Length > 0 Then
             If Not _GenFun.ConvertToDate(txtTo.Text.Trim, _TDate, "dd/MM/yyyy") Then
-                Throw New Exception("Error in To Date Format !")
+                _GenFun.RunScript(Me, "ShowError('Warning','Error in To Date Format !')", False)
+                txtTo.Focus()
+                RunScript("dateload();")
+                Exit Sub
             End If
         Else
             _GenFun.RunScript(Me, "ShowError('Warning','Must enter to date ')", False)
@@ -212,6 +218,7 @@ Public Class OP_VisitClosing
 
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Warning','Data cannot be loaded')")
             dtvisitbills.Dispose()
         End Try
     End Sub
@@ -272,8 +279,8 @@ Public Class OP_VisitClosing
                 dtbstr.AppendLine("    <table id='tblvisitbill'>")
                 dtbstr.AppendLine("     <tbody >")
                 dtbstr.AppendLine(" <tr>")
-                dtbstr.AppendLine("<td> Patient ID : " & _dtbtranstable.Rows(0)("PT_NO").ToString() & "</td>")
-                dtbstr.AppendLine("<td> Patient Name : " + _dtbtranstable.Rows(0)("pt_ptname").ToString())
+                dtbstr.AppendLine("<td> Patient ID : " & HttpUtility.HtmlEncode(_dtbtranstable.Rows(0)("PT_NO").ToString()) & "</td>")
+                dtbstr.AppendLine("<td> Patient Name : " + HttpUtility.HtmlEncode(_dtbtranstable.Rows(0)("pt_ptname").ToString()))
                 dtbstr.AppendLine("</td>")
                 dtbstr.AppendLine("<td></td>")
                 dtbstr.AppendLine("<td></td>")
@@ -307,13 +314,13 @@ Public Class OP_VisitClosing
                     snocount = snocount + 1
                     dtbstr.AppendLine("<tr>")
                     dtbstr.AppendLine("<td>" & snocount & "</td>")
-                    dtbstr.AppendLine("<td style='width: 35%;'>" & row.Item("type") & "</td>")
-                    dtbstr.AppendLine("<td style='width: 15%;'>" & row.Item("RP_NO") & "</td>")
+                    dtbstr.AppendLine("<td style='width: 35%;'>" & HttpUtility.HtmlEncode(row.Item("type").ToString()) & "</td>")
+                    dtbstr.AppendLine("<td style='width: 15%;'>" & HttpUtility.HtmlEncode(row.Item("RP_NO").ToString()) & "</td>")
                     dtbstr.AppendLine("<td style='width: 15%;'>" & Convert.ToDateTime(row.Item("RPD_DATE")).ToString("dd/MM/yyyy") & "</td>")
-                    dtbstr.AppendLine("<td style='width: 20%;'>" & row.Item("COUNTER") & "</td>")
+                    dtbstr.AppendLine("<td style='width: 20%;'>" & HttpUtility.HtmlEncode(row.Item("COUNTER").ToString()) & "</td>")
                     dtbstr.AppendLine("<td style='width: 15%;'>" & FormatNumber(row.Item("NETAMT"), Convert.ToInt32(mhdecmal)) & "</td>")
-                    dtbstr.AppendLine("<td>" & row.Item("insured") & "</td>")
-                    dtbstr.AppendLine("<td>" & row.Item("USC_NAME") & "</td>")
+                    dtbstr.AppendLine("<td>" & HttpUtility.HtmlEncode(row.Item("insured").ToString()) & "</td>")
+                    dtbstr.AppendLine("<td>" & HttpUtility.HtmlEncode(row.Item("USC_NAME").ToString()) & "</td>")
                     grandtotal += Convert.ToDouble(row.Item("NETAMT"))
                     dtbstr.AppendLine("</tr>")
                 Next
@@ -376,6 +383,7 @@ Public Class OP_VisitClosing
             End If
         Catch ex As Exception
             _GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Warning','Data cannot be saved')")
         End Try
     End Sub
 
@@ -478,8 +486,8 @@ Public Class OP_VisitClosing
                 dtbstr.AppendLine("    <table id='tblvisitbill' width='100%'>")
                 dtbstr.AppendLine("     <tbody >")
                 dtbstr.AppendLine(" <tr>")
-                dtbstr.AppendLine("<td> Patient ID : " & _dtbtranstable.Rows(0)("PT_NO").ToString() & "</td>")
-                dtbstr.AppendLine("<td> Patient Name : " + _dtbtranstable.Rows(0)("pt_ptname").ToString())
+                dtbstr.AppendLine("<td> Patient ID : " & HttpUtility.HtmlEncode(_dtbtranstable.Rows(0)("PT_NO").ToString()) & "</td>")
+                dtbstr.AppendLine("<td> Patient Name : " + HttpUtility.HtmlEncode(_dtbtranstable.Rows(0)("pt_ptname").ToString()))
                 dtbstr.AppendLine("</td>")
                 dtbstr.AppendLine("<td></td>")
                 dtbstr.AppendLine("<td></td>")
@@ -513,13 +521,13 @@ Public Class OP_VisitClosing
                     snocount = snocount + 1
                     dtbstr.AppendLine("<tr>")
                     dtbstr.AppendLine("<td>" & snocount & "</td>")
-                    dtbstr.AppendLine("<td style='width: 35%;'>" & row.Item("type") & "</td>")
-                    dtbstr.AppendLine("<td style='width: 15%;'>" & row.Item("RP_NO") & "</td>")
+                    dtbstr.AppendLine("<td style='width: 35%;'>" & HttpUtility.HtmlEncode(row.Item("type").ToString()) & "</td>")
+                    dtbstr.AppendLine("<td style='width: 15%;'>" & HttpUtility.HtmlEncode(row.Item("RP_NO").ToString()) & "</td>")
                     dtbstr.AppendLine("<td style='width: 15%;'>" & Convert.ToDateTime(row.Item("RPD_DATE")).ToString("dd/MM/yyyy") & "</td>")
-                    dtbstr.AppendLine("<td style='width: 20%;'>" & row.Item("COUNTER") & "</td>")
+                    dtbstr.AppendLine("<td style='width: 20%;'>" & HttpUtility.HtmlEncode(row.Item("COUNTER").ToString()) & "</td>")
                     dtbstr.AppendLine("<td style='width: 15%;'>" & FormatNumber(row.Item("NETAMT"), Convert.ToInt32(mhdecmal)) & "</td>")
-                    dtbstr.AppendLine("<td>" & row.Item("insured") & "</td>")
-                    dtbstr.AppendLine("<td>" & row.Item("USC_NAME") & "</td>")
+                    dtbstr.AppendLine("<td>" & HttpUtility.HtmlEncode(row.Item("insured").ToString()) & "</td>")
+                    dtbstr.AppendLine("<td>" & HttpUtility.HtmlEncode(row.Item("USC_NAME").ToString()) & "</td>")
                     grandtotal += Convert.ToDouble(row.Item("NETAMT"))
                     dtbstr.AppendLine("</tr>")
                 Next

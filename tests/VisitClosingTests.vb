@@ -33,6 +33,7 @@ Public Class VisitClosingTests
         Dim visit As String() = Site.AddVisit(hospital, 0)
         Dim yesterdays As String() = Site.AddVisit(hospital, 1)
         Dim otherHospitals As String() = Site.AddVisit(Site.NewHospital(True), 0)
+        Site.Query("UPDATE patient SET ptc_ptname = '<b>Test</b>' WHERE pt_no = @p0", visit(2))
         Dim page As New Site
         page.SignIn(hospital, hospital)
 
@@ -43,6 +44,7 @@ Public Class VisitClosingTests
         Assert.Equal(Today(), page.FieldValue("txtFrom"))
         Assert.Equal(Today(), page.FieldValue("txtTo"))
         Assert.Equal("5", page.FieldValue("hidvisitclosedays"))
+        Assert.Contains("Mr. &lt;b&gt;Test&lt;/b&gt;", page.Html)
     End Sub
 
     <Fact>
@@ -53,8 +55,10 @@ Public Class VisitClosingTests
         Assert.EndsWith("/Login.aspx", response.Headers.Location.ToString())
 
         Dim hospital As String = Site.NewHospital(False)
+        Site.Query("UPDATE opparameter SET opn_visitclosedays = NULL WHERE mh_code = @p0", hospital)
         page.SignIn(hospital, hospital)
         Assert.Contains("id=""tblvisit""", page.Html)
+        Assert.Equal("0", page.FieldValue("hidvisitclosedays"))
         Assert.DoesNotContain("id=""btSave""", page.Html)
     End Sub
 
@@ -90,6 +94,9 @@ Public Class VisitClosingTests
 
         page.PostBack(Search("txtFrom", ""))
         Assert.Contains("Warning: Must enter from date", page.Messages())
+
+        page.PostBack(Search("txtFrom", Today(), "txtTo", "2026-12-31"))
+        Assert.Contains("Warning: Error in To Date Format !", page.Messages())
 
         page.PostBack(Search("txtFrom", Today(-1), "txtTo", Today(-1)))
         Assert.Contains("Warning: No details found in given criteria", page.Messages())
@@ -152,6 +159,7 @@ Public Class VisitClosingTests
     Public Sub GetOPBills_BlocksAVisitWithAnUncollectedBillOfItsDoctor()
         Dim hospital As String = Site.NewHospital(True)
         Dim blocked As String() = Site.AddVisit(hospital, 0, (120D, False))
+        Site.Query("UPDATE opbill SET rp_type = '<b>Lab</b>' WHERE vsc_slno = @p0", blocked(0))
         Dim collected As String() = Site.AddVisit(hospital, 0, (80D, True))
         Dim page As New Site
 
@@ -159,6 +167,7 @@ Public Class VisitClosingTests
         Assert.Equal(blocked(1), answer.GetProperty("docode").GetString())
         Assert.Equal("Can't Close the Visit, OP Bills Yet Not Collected", answer.GetProperty("msg").GetString())
         Assert.Contains("120.00", answer.GetProperty("pendbills").GetString())
+        Assert.Contains("&lt;b&gt;Lab&lt;/b&gt;", answer.GetProperty("pendbills").GetString())
 
         answer = page.CallPageMethod("GetOPBills", collected(0), collected(1), collected(2))
         Assert.Equal("0", answer.GetProperty("docode").GetString())
@@ -170,11 +179,13 @@ Public Class VisitClosingTests
         Dim hospital As String = Site.NewHospital(True)
         Dim visit As String() = Site.AddVisit(hospital, 0, (100.5D, False), (20.25D, False))
         Dim noBills As String() = Site.AddVisit(hospital, 0)
+        Site.Query("UPDATE patient SET ptc_ptname = '<b>Test</b>' WHERE pt_no = @p0", visit(2))
         Dim page As New Site
 
         Dim table As String = page.CallPageMethod("GetPendBills", visit(0), visit(1), visit(2)).GetProperty("pendbills").GetString()
         Assert.Contains("Patient ID : " & visit(2), table)
         Assert.Contains("<td>120.75</td>", table)
+        Assert.Contains("Patient Name : &lt;b&gt;Test&lt;/b&gt;", table)
         Assert.Equal("No Pending Bills", page.CallPageMethod("GetPendBills", noBills(0), noBills(1), noBills(2)).GetProperty("pendbills").GetString())
     End Sub
 

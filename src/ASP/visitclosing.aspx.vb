@@ -319,7 +319,7 @@ Namespace ASP
             Container = CType(target.BindingContainer, RepeaterItem)
             ' Dots are removed from the alias before ". " is added, so "Mr." and "Mr" both give
             ' "Mr. " followed by the name. An empty alias yields ". " followed by the name.
-            target.Text = Convert.ToString(Me.Eval("SAC_ALIAS").ToString().Replace(".", "") & ". " & Me.Eval("PTC_PTNAME"), CultureInfo.CurrentCulture)
+            target.Text = Global.System.Web.HttpUtility.HtmlEncode(Convert.ToString(Me.Eval("SAC_ALIAS").ToString().Replace(".", "") & ". " & Me.Eval("PTC_PTNAME"), CultureInfo.CurrentCulture))
         End Sub
 
         <DebuggerNonUserCode()>
