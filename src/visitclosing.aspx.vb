@@ -59,7 +59,6 @@ Public Class OP_VisitClosing
             LoadRights()
             txtFrom.Text = New OPVisitCloseBLL().GetDate
             txtTo.Text = New OPVisitCloseBLL().GetDate
-            Dim objgen As New GenFunction
             Dim DT As DataTable = (New RegistrationBLL).GetParamData(Session("HoCode").ToString())
             Dim visitclosingdays As Integer
             visitclosingdays = 0
@@ -153,24 +152,24 @@ Public Class OP_VisitClosing
         rptvisit.DataSource = Nothing
         rptvisit.DataBind()
         Try
-            If txtFrom.Text.ToString = "" Then
+            If txtFrom.Text = "" Then
                 RunScript("ShowError('Warning','Please enter from date')")
                 Exit Sub
             Else
-                FdateStr = txtFrom.Text.ToString & " 00:00:00"
+                FdateStr = txtFrom.Text & " 00:00:00"
             End If
-            If txtTo.Text.ToString = "" Then
+            If txtTo.Text = "" Then
                 RunScript("ShowError('Warning','Please enter to date')")
                 Exit Sub
             Else
-                TdateStr = txtTo.Text.ToString & " 23:59:59"
+                TdateStr = txtTo.Text & " 23:59:59"
             End If
             settings = settingsBLL.GetHospitalSettings
             Criteria.Clear()
             CriteriaVisit = " VISITKEY.vsc_mhcode ='" & IIf(Session("HoCode") <> Nothing, Session("HoCode"), "") & "'"
             CriteriaVisitclose = " Visitmast.Mh_Code ='" & IIf(Session("HoCode") <> Nothing, Session("HoCode"), "") & "'"
 
-            If (FdateStr.ToString().Trim.Length > 0 And TdateStr.ToString().Trim.Length > 0) Then
+            If (FdateStr.Trim.Length > 0 And TdateStr.Trim.Length > 0) Then
                 CriteriaVisit = CriteriaVisit & _
                                 "and TRUNC (VISITKEY.VSD_DATE) BETWEEN TO_DATE ('" & FdateStr.ToString().Replace("'", "''") & "',  'dd-MM-yyyy hh24:mi:ss') " & _
                                 " And TO_DATE ('" & TdateStr.ToString().Replace("'", "''") & "',  'dd-MM-yyyy hh24:mi:ss') " & _
@@ -182,13 +181,13 @@ Public Class OP_VisitClosing
             End If
             Dim ptno As String = txtPtNo.Text.Trim()
             Dim ptclass As New PatientBLL
-            If (ptno.ToString.Trim.Length > 0 And ptno.ToString <> "0") Then
+            If (ptno.Length > 0 And ptno <> "0") Then
                 txtPtNo.Text = ptclass.PatientNumberConvert(ptno.Trim())
                 RunScript("$('#txtPtNo').val('" & txtPtNo.Text & "')")
                 CriteriaVisit = CriteriaVisit & " and VISITKEY.PT_NO Like ('%" & ptno.Replace("'", "''") & "%')  "
             End If
             uscode = hidUserCode.Value.Trim()
-            If uscode.ToString.Trim.Length > 0 Then
+            If uscode.Length > 0 Then
                 CriteriaVisitclose = CriteriaVisitclose + "and visitmast.us_code = '" & uscode.Replace("'", "''") & "'"
             End If
             dtvisitbills = obj.GetVisitList(CriteriaVisit, CriteriaVisitclose)
@@ -229,7 +228,6 @@ Public Class OP_VisitClosing
             Dim _BLL As New VisitBLL
             Dim _Genfunc As New GenFunction
             Dim _dataTable As New DataTable
-            Dim _selectitem As New ListItem("", "")
             _dataTable = _BLL.GetClosingReason("")
             If _dataTable.Rows.Count > 0 Then
                 Dim ComboBox As DropDownList = DirectCast(rptvisit.Items(rowno).FindControl("drp_reason"), DropDownList)
@@ -364,7 +362,7 @@ Public Class OP_VisitClosing
                     Dim remarks As TextBox = DirectCast(rptvisit.Items(rowno).FindControl("txtremarks"), TextBox)
                     If remarks.Text.Trim = "" Then
                         RunScript("ShowError('Warning','Enter remarks')")
-                        CType(rptvisit.Items(rowno).FindControl("txtremarks"), TextBox).Focus()
+                        remarks.Focus()
                         Exit Sub
                     End If
                 End If
@@ -464,7 +462,6 @@ Public Class OP_VisitClosing
     <System.Web.Services.WebMethod()> _
     Public Shared Function GetPendBills(ByVal paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
         Dim _opcbl As New OPVisitCloseBLL
-        Dim _dtpendbills As New DataTable
 
         Dim _returnData As New Dictionary(Of String, String)
 
@@ -475,7 +472,6 @@ Public Class OP_VisitClosing
         Dim _dtbtranstable As New DataTable
         Dim mhdecmal As Decimal
         Dim dtbstr As New StringBuilder
-        Dim vscslno As String = ""
         Try
             _hospital = (_hospitalBLL.Retrieve(Criteria))(0)
             mhdecmal = Convert.ToDecimal(_hospital.HospitalDecimal)
